@@ -110,7 +110,7 @@ Public Class Curso_Formacion
         Dim nombre_fichero_pdf As String
         Dim id_empleado As Integer
         Dim id_curso As Integer
-        Dim dir_ubicacion = TextBox1.Text + "\"
+        Dim dir_ubicacion = TextBox1.Text + Path.DirectorySeparatorChar
         Dim fecha As Date = DateTimePicker1.Value
         ' STR_TO_DATE reads the text as day/month/four-digit year. This holds only when the
         ' current culture's short date pattern uses that order.
@@ -132,9 +132,10 @@ Public Class Curso_Formacion
             Try
                 'recorrer filas del datagrid
                 For Each row As DataGridViewRow In DataGridView1.Rows
+                    estado = DataGridView1.Item(2, row.Index).Value
+                    If estado <> "Correcto" Then Continue For
                     nombre_fichero_pdf = DataGridView1.Item(1, row.Index).Value.ToString 'nombre del fichero pdf añadido
                     id_empleado = DataGridView1.Item(10, row.Index).Value 'ID de empleado en la BBDD de la empresa
-                    estado = DataGridView1.Item(2, row.Index).Value
                     id_curso = DataGridView1.Item(11, row.Index).Value
                     fecha_realiza = MySqlHelper.EscapeString(DataGridView1.Item(12, row.Index).Value)
                     ' The local file must be exactly the DNI plus ".pdf" in the chosen folder.
@@ -196,14 +197,14 @@ Public Class Curso_Formacion
                             ' both the remote file name and id_upload in the relation row.
                             Dim ultimoID As Long = cnx.ultimo_id("uploads")
                             'subimos archivo
-                            Dim client As New SftpClient("203.0.113.10", 222, "usuario_sftp", "<SFTP_PASSWORD>")
+                            Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
                             client.Connect()
                             client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
                             Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
                             client.BufferSize = 4096
                             ' The remote name is the upload id plus the extension, e.g. "517.pdf".
                             ' The assigned name is kept only in the uploads row.
-                            client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext, Nothing)
+                            client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
 
                             Dim sql4 = "INSERT INTO empleados_uploads_cursos (id_empleado, id_curso,f_realizacion, id_upload, id_empleado_mod, fh_ult_mod, id_empleado_creacion, fh_creacion)
                                         VALUES (" + id_empleado.ToString + ", " + id_curso.ToString + ", " + fecha_q + ", " + ultimoID.ToString + ", " + IIf(_auth_id = 0, "Null", _auth_id) + ", Now(), " + IIf(_auth_id = 0, "Null", _auth_id) + ", Now())" 'ambos id_empleados son el que crea el curso, aunque se puede hacer que uno u otro sean un select distinto
@@ -219,15 +220,15 @@ Public Class Curso_Formacion
 
                                     Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                     'subimos archivo
-                                    Dim client As New SftpClient("203.0.113.10", 222, "usuario_sftp", "<SFTP_PASSWORD>")
+                                    Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
                                     client.Connect()
                                     client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
                                     Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
                                     client.BufferSize = 4096
-                                    client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext, Nothing)
+                                    client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
 
                                     'insertamos en la BBDD la relación
-                                    Dim sql6 = "INSERT INTO empleados_uploads_cursos (id_curso_empleado, f_realizacion, id_upload, id_empleado_mod, fh_ult_mod) SELECT e.id_curso_empleado, '" + fecha_realiza + "' AS f_realizacion, " + ultimoID.ToString + " 
+                                    Dim sql6 = "INSERT INTO empleados_uploads_cursos (id_curso_empleado, f_realizacion, id_upload, id_empleado_mod, fh_ult_mod) SELECT e.id_curso_empleado, " + fecha_q + " AS f_realizacion, " + ultimoID.ToString + " 
                                     AS id_upload, " + IIf(_auth_id = 0, "Null", _auth_id) + " AS id_empleado_mod, '" + fecha_actual + "' AS fh_ult_mod FROM empleados_uploads_cursos AS e 
                                     LEFT JOIN cursos AS c ON c.id_curso=e.id_curso WHERE e.id_empleado = " + id_empleado.ToString + " AND e.id_curso = " + id_curso.ToString + " AND e.f_realizacion = (select max(eu.f_realizacion) from 
                                     empleados_uploads_cursos as eu WHERE eu.id_empleado = " + id_empleado.ToString + " AND eu.id_curso = " + id_curso.ToString + ") ON DUPLICATE KEY UPDATE f_realizacion = VALUES (f_realizacion), id_upload = VALUES (id_upload), id_empleado_mod = VALUES (id_empleado_mod), fh_ult_mod = VALUES (fh_ult_mod)"
@@ -242,7 +243,7 @@ Public Class Curso_Formacion
                                 End If
                             Else
 
-                                If bbdd_f_realizacion.ToString = fecha.ToString Then 'si tenia ese curso y ademas la misma fecha de realizacion
+                                If CDate(bbdd_f_realizacion) = fecha.Date Then 'si tenia ese curso y ademas la misma fecha de realizacion
                                     If bbdd_id_upload = -1 Then 'Y por ANTERIOR no tenía documento asociado
 
                                         'cargamos documento
@@ -251,12 +252,12 @@ Public Class Curso_Formacion
 
                                         Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                         'subimos archivo
-                                        Dim client As New SftpClient("203.0.113.10", 222, "usuario_sftp", "<SFTP_PASSWORD>")
+                                        Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
                                         client.Connect()
                                         client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
                                         Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
                                         client.BufferSize = 4096
-                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext, Nothing)
+                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
 
                                         'insertamos en la BBDD la relación
                                         Dim sql3 = "INSERT INTO empleados_uploads_cursos (id_curso_empleado, id_upload, id_empleado_mod, fh_ult_mod) SELECT e.id_curso_empleado, " + ultimoID.ToString + " AS id_upload, " + IIf(_auth_id = 0, "Null", _auth_id) + " AS id_empleado_mod, '" + fecha_actual + "' AS fh_ult_mod  FROM empleados_uploads_cursos AS e 
@@ -282,12 +283,12 @@ Public Class Curso_Formacion
 
                                         Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                         'subimos archivo
-                                        Dim client As New SftpClient("203.0.113.10", 222, "usuario_sftp", "<SFTP_PASSWORD>")
+                                        Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
                                         client.Connect()
                                         client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
                                         Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
                                         client.BufferSize = 4096
-                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext, Nothing)
+                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
 
                                         'insertamos en la BBDD el nuevo curso
                                         Dim sql4 = "INSERT INTO empleados_uploads_cursos (id_empleado, id_curso,f_realizacion, id_upload, id_empleado_mod, fh_ult_mod, id_empleado_creacion, fh_creacion)
@@ -476,7 +477,7 @@ ORDER BY id_tipo_curso DESC"
 
                     For Each foundFile As String In My.Computer.FileSystem.GetFiles(
                            TextBox1.Text, FileIO.SearchOption.SearchTopLevelOnly, "*.pdf")
-                        dni_a_sustituir = foundFile.Replace(dnis_final + "\", "") 'eliminar la ubicación de los pdf
+                        dni_a_sustituir = foundFile.Replace(dnis_final + Path.DirectorySeparatorChar, "") 'eliminar la ubicación de los pdf
                         ' The text before the first dot is the DNI used to match employees, so
                         ' "12345678.pdf" gives "12345678". listado holds each DNI once for the
                         ' query, but every file still gets its own grid row.
@@ -553,7 +554,7 @@ ORDER BY id_tipo_curso DESC"
                     ' Only rows with a non-empty dni_sf get "Correcto", and Button1_Click uploads
                     ' and writes to the database only for those. Files whose DNI is not found keep
                     ' an empty status.
-                    If (tbl.Rows(recorrido).Item(1) = "" Or IsDBNull(tbl.Rows(recorrido).Item(1))) Then
+                    If (IsDBNull(tbl.Rows(recorrido).Item(1)) OrElse tbl.Rows(recorrido).Item(1) = "") Then
                         DataGridView1.Item(2, row.Index).Value = "Error"
 
                     Else

@@ -45,7 +45,7 @@ Public Class Funciones
         msg.Subject = ast
         msg.Body = cp
 
-        Dim sf As New SftpClient("203.0.113.10", 222, "<SFTP_USER>", "<SFTP_PASSWORD>")
+        Dim sf As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
         sf.Connect()
 
         att = New ArrayList
@@ -58,7 +58,7 @@ Public Class Funciones
             Dim s_carp As String = (adjunto.Split(".")(0).Split("/")(adjunto.Split(".")(0).Split("/").Count - 1))
 
             Try
-                Dim fn As String = "C:\Formacion_solvirel\" & rel_nombres.Item(s_carp)
+                Dim fn As String = ConfigurationManager.AppSettings("carpeta_local") & rel_nombres.Item(s_carp)
                 Using Stream As Stream = System.IO.File.OpenWrite(fn)
                     sf.DownloadFile(adjunto, Stream)
                     Stream.Close()
@@ -99,7 +99,7 @@ Public Class Funciones
             MessageBox.Show("Error: " & ex.Message, "Error al enviar correo", MessageBoxButtons.OK)
         End Try
 
-        Dim directoryName As String = "C:\Formacion_solvirel\"
+        Dim directoryName As String = ConfigurationManager.AppSettings("carpeta_local")
         Dim filesDelete() As String = IO.Directory.GetFiles(directoryName, "*")
         For Each fileToDelete As String In filesDelete
             System.IO.File.Delete(fileToDelete)
@@ -107,8 +107,8 @@ Public Class Funciones
     End Function
 
     Private Sub crear_directorio()
-        If (Not System.IO.Directory.Exists("C:\Formacion_solvirel")) Then
-            System.IO.Directory.CreateDirectory("C:\Formacion_solvirel")
+        If (Not System.IO.Directory.Exists(ConfigurationManager.AppSettings("carpeta_local"))) Then
+            System.IO.Directory.CreateDirectory(ConfigurationManager.AppSettings("carpeta_local"))
         End If
     End Sub
 

@@ -26,6 +26,8 @@ Public Class Panelinicio
                 If auth.autenticarUsuarioLDAP("LDAP://", "mail.solvirel-e.example", email.Text, password.Text) Then
                     Dim inicio As New Curso_Formacion
                     inicio._auth_id = auth.id_empleado_auth
+                    recuperar_permisos()
+                    inicio._permisos = permisos
                     inicio.Show()
                     ' OCULTAR PANEL DE INICIO
                     Me.Hide()
@@ -57,6 +59,8 @@ Public Class Panelinicio
                 If id_usuario_externo <> -1 Then
                     Dim inicio As New Curso_Formacion
                     inicio._auth_id = auth.id_empleado_auth
+                    recuperar_permisos()
+                    inicio._permisos = permisos
                     inicio.Show()
                     ' OCULTAR PANEL DE INICIO
                     Me.Hide()
