@@ -16,6 +16,7 @@ Public Class Curso_Formacion
         RemoveHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
         cargarcursos(ComboBox1, tabla_01)
         ComboBox1.ResetText()
+        ComboBox1.SelectedIndex = -1
         AddHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
 
         DataGridView1.Visible = True
