@@ -100,8 +100,8 @@ fi
 if [ ! -f "$RUN/cert.pem" ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=mail.solvirel-e.example" \
     -addext "subjectAltName=DNS:mail.solvirel-e.example" -keyout "$RUN/key.pem" -out "$RUN/cert.pem" 2>/dev/null
-  cert-sync --quiet --user "$RUN/cert.pem"
 fi
+cert-sync --quiet --user "$RUN/cert.pem"
 if ! pgrep -f "smtp.py $RUN" >/dev/null; then
   /usr/bin/python3 "$HERE/smtp.py" "$RUN" >"$RUN/smtp.log" 2>&1 &
 fi
