@@ -101,6 +101,8 @@ if [ ! -f "$RUN/cert.pem" ]; then
   openssl req -x509 -newkey rsa:2048 -nodes -days 3650 -subj "/CN=mail.solvirel-e.example" \
     -addext "subjectAltName=DNS:mail.solvirel-e.example" -keyout "$RUN/key.pem" -out "$RUN/cert.pem" 2>/dev/null
 fi
+# a certificate of the same name trusted before is replaced
+rm -f "$HOME/.config/.mono/new-certs/Trust/$(openssl x509 -subject_hash -noout -in "$RUN/cert.pem").0"
 cert-sync --quiet --user "$RUN/cert.pem"
 if ! pgrep -f "smtp.py $RUN" >/dev/null; then
   /usr/bin/python3 "$HERE/smtp.py" "$RUN" >"$RUN/smtp.log" 2>&1 &

@@ -1,5 +1,6 @@
 Public Class InicioTests
     Public Sub New()
+        Cursos_Formacion.My.MyProject.Forms.Panelinicio = Nothing ' each test starts from a new login window
         Sql("REPLACE INTO empleados (cod_empleado, email, is_activo_doraemon) VALUES (1001, 'pepe@solvirel-e.example', 1), (1002, 'ana@solvirel-pt.example', 1);
              DELETE FROM usuarios_sistema WHERE username = 'externo';
              INSERT INTO usuarios_sistema (username, password) VALUES ('externo', AES_ENCRYPT(MD5('externo123'), 'formacion'));
