@@ -198,14 +198,16 @@ Public Class Curso_Formacion
                             ' both the remote file name and id_upload in the relation row.
                             Dim ultimoID As Long = cnx.ultimo_id("uploads")
                             'subimos archivo
-                            Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
-                            client.Connect()
-                            client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
-                            Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
-                            client.BufferSize = 4096
-                            ' The remote name is the upload id plus the extension, e.g. "517.pdf".
-                            ' The assigned name is kept only in the uploads row.
-                            client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                            Using client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
+                                client.Connect()
+                                client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
+                                Using fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
+                                    client.BufferSize = 4096
+                                    ' The remote name is the upload id plus the extension, e.g. "517.pdf".
+                                    ' The assigned name is kept only in the uploads row.
+                                    client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                End Using
+                            End Using
 
                             Dim sql4 = "INSERT INTO empleados_uploads_cursos (id_empleado, id_curso,f_realizacion, id_upload, id_empleado_mod, fh_ult_mod, id_empleado_creacion, fh_creacion)
                                         VALUES (" + id_empleado.ToString + ", " + id_curso.ToString + ", " + fecha_q + ", " + ultimoID.ToString + ", " + IIf(_auth_id = 0, "Null", _auth_id) + ", Now(), " + IIf(_auth_id = 0, "Null", _auth_id) + ", Now())" 'ambos id_empleados son el que crea el curso, aunque se puede hacer que uno u otro sean un select distinto
@@ -221,12 +223,14 @@ Public Class Curso_Formacion
 
                                     Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                     'subimos archivo
-                                    Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
-                                    client.Connect()
-                                    client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
-                                    Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
-                                    client.BufferSize = 4096
-                                    client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                    Using client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
+                                        client.Connect()
+                                        client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
+                                        Using fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
+                                            client.BufferSize = 4096
+                                            client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                        End Using
+                                    End Using
 
                                     'insertamos en la BBDD la relación
                                     Dim sql6 = "INSERT INTO empleados_uploads_cursos (id_curso_empleado, f_realizacion, id_upload, id_empleado_mod, fh_ult_mod) SELECT e.id_curso_empleado, " + fecha_q + " AS f_realizacion, " + ultimoID.ToString + " 
@@ -253,12 +257,14 @@ Public Class Curso_Formacion
 
                                         Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                         'subimos archivo
-                                        Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
-                                        client.Connect()
-                                        client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
-                                        Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
-                                        client.BufferSize = 4096
-                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                        Using client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
+                                            client.Connect()
+                                            client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
+                                            Using fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
+                                                client.BufferSize = 4096
+                                                client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                            End Using
+                                        End Using
 
                                         'insertamos en la BBDD la relación
                                         Dim sql3 = "INSERT INTO empleados_uploads_cursos (id_curso_empleado, id_upload, id_empleado_mod, fh_ult_mod) SELECT e.id_curso_empleado, " + ultimoID.ToString + " AS id_upload, " + IIf(_auth_id = 0, "Null", _auth_id) + " AS id_empleado_mod, '" + fecha_actual + "' AS fh_ult_mod  FROM empleados_uploads_cursos AS e 
@@ -284,12 +290,14 @@ Public Class Curso_Formacion
 
                                         Dim ultimoID As Long = cnx.ultimo_id("uploads")
                                         'subimos archivo
-                                        Dim client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
-                                        client.Connect()
-                                        client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
-                                        Dim fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
-                                        client.BufferSize = 4096
-                                        client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                        Using client As New SftpClient(ConfigurationManager.AppSettings("sftp_host"), 222, ConfigurationManager.AppSettings("sftp_usuario"), ConfigurationManager.AppSettings("sftp_password"))
+                                            client.Connect()
+                                            client.ChangeDirectory("/var/www/html/portalSolvirel/uploads/cursos/")
+                                            Using fs As New IO.FileStream(dir_ubicacion + nombre_fichero_local, FileMode.Open)
+                                                client.BufferSize = 4096
+                                                client.UploadFile(fs, ultimoID.ToString + "." + nombre_fichero_pdf_ext)
+                                            End Using
+                                        End Using
 
                                         'insertamos en la BBDD el nuevo curso
                                         Dim sql4 = "INSERT INTO empleados_uploads_cursos (id_empleado, id_curso,f_realizacion, id_upload, id_empleado_mod, fh_ult_mod, id_empleado_creacion, fh_creacion)
@@ -513,6 +521,7 @@ ORDER BY id_tipo_curso DESC"
     End Sub
 
     Private Sub consulta_datos_subir(ByVal listado As ArrayList, ByVal tbl As DataTable)
+        If listado.Count = 0 Then Exit Sub
         Dim Dnis As String = Nothing
         Dim dnis_sql As New List(Of String)
         For Each dni As Object In listado

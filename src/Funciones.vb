@@ -34,7 +34,7 @@ Public Class Funciones
 
         msg.From = New MailAddress(mail_sender, mail_user, System.Text.Encoding.UTF8)
         Dim cD_oculto As String = "copia.oculta@solvirel-e.example"
-        Dim emails As Array = cD.Split(";")
+        Dim emails As Array = cD.Split({";"c}, StringSplitOptions.RemoveEmptyEntries)
 
         For Each em As String In emails
             msg.To.Add(em)
@@ -69,6 +69,7 @@ Public Class Funciones
                 MessageBox.Show(ex.Message)
             End Try
         Next
+        sf.Dispose()
 
         msg.AlternateViews.Add(vista)
         msg.BodyEncoding = System.Text.Encoding.UTF8
@@ -96,6 +97,7 @@ Public Class Funciones
 
             MessageBox.Show("Su mensaje de correo ha sido enviado.", "Correo enviado", MessageBoxButtons.OK)
         Catch ex As Exception
+            msg.Attachments.Dispose()
             MessageBox.Show("Error: " & ex.Message, "Error al enviar correo", MessageBoxButtons.OK)
         End Try
 

@@ -34,6 +34,7 @@ Public Class autenticarLDAP
 
             lect.Close()
             cnx.cerrarConexion()
+            If is_activo = 0 Then Return False
         Catch e As Exception
             Return False
         End Try

@@ -58,7 +58,7 @@ Public Class Panelinicio
                 ' VALIDAR QUE SE ENCUENTRA USUARIO PARA ABRIR LA SESION DE ESE USUARIOS DE LO CONTRARIO COMO EN LOS OTROS CASOS MUESTRA EL MENSAJE
                 If id_usuario_externo <> -1 Then
                     Dim inicio As New Curso_Formacion
-                    inicio._auth_id = auth.id_empleado_auth
+                    inicio._auth_id = id_usuario_externo
                     recuperar_permisos()
                     inicio._permisos = permisos
                     inicio.Show()

@@ -27,8 +27,11 @@ Module Ayuda
                                Next
                            End Sub
         t.Start()
-        accion()
-        t.Stop()
+        Try
+            accion()
+        Finally
+            t.Stop()
+        End Try
         Return textos
     End Function
 

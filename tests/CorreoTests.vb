@@ -10,7 +10,7 @@ Public Class CorreoTests
         Dim antes = Directory.GetFiles(buzon)
         Dim adjuntos As New ArrayList From {Remota & "801.pdf", Remota & "802.pdf"}
         Dim nombres As New Hashtable From {{"801", "Certificado Uno.pdf"}, {"802", "Certificado Dos.pdf"}}
-        Dim textos = Responder(Sub() Call New Funciones(adjuntos, nombres, 0).EnvioMail("ana@cliente.example;luis@cliente.example", "Certificados", "<p>Hola</p>"))
+        Dim textos = Responder(Sub() Call New Funciones(adjuntos, nombres, 0).EnvioMail("ana@cliente.example;luis@cliente.example;", "Certificados", "<p>Hola</p>"))
         Assert.Equal({"Su mensaje de correo ha sido enviado."}, textos)
         Dim correo = File.ReadAllText(Directory.GetFiles(buzon).Except(antes).Single())
         For Each parte In {"X-Envelope-From: pepe@solvirel-e.example", "X-Envelope-To: ana@cliente.example, luis@cliente.example", "Subject: Certificados",

@@ -90,8 +90,11 @@ Public Class CursoTests
     <Fact>
     Public Sub Ejecutar_SubeLosCorrectosYAnotaLaNuevaRelacion()
         Dim f = Abrir()
-        Cargar(f, "Curso PRL [901] (15-03-2024)", "90000001", "90000002", "90000099")
+        Dim carpeta = Cargar(f, "Curso PRL [901] (15-03-2024)", "90000001", "90000002", "90000099")
         Assert.Empty(Responder(AddressOf f.Button1.PerformClick))
+        ' The SFTP session and the local PDF are released.
+        Assert.DoesNotContain(Net.NetworkInformation.IPGlobalProperties.GetIPGlobalProperties().GetActiveTcpConnections(), Function(c) c.RemoteEndPoint.Port = 222 AndAlso c.State = Net.NetworkInformation.TcpState.Established)
+        File.Open(Path.Combine(carpeta, "90000001.pdf"), FileMode.Open, FileAccess.ReadWrite, FileShare.None).Close()
         Assert.Equal(New Dictionary(Of String, String) From {{"90000001", "Nuevo curso añadido con documento"}, {"90000002", "Error"}, {"90000099", ""}}, Estados(f))
         SubidoPara(901, 901, "2024-03-15")
         Assert.Equal("90000001A_SEV_CS_PRL_15-03-2024_15-03-2025_Empleado Uno", Sql("SELECT nombre_fichero FROM uploads"))

@@ -14,8 +14,8 @@ Public Class InicioTests
         Dim vista As Form = Nothing
         Dim t As New Timer With {.Interval = 200}
         AddHandler t.Tick, Sub()
-                               vista = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) f.Visible)
-                               If vista IsNot Nothing Then t.Stop() : vista.Close()
+                               Dim visibles = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
+                               If visibles.Any() Then t.Stop() : vista = visibles.Last() : visibles.ForEach(Sub(f) f.Close())
                            End Sub
         t.Start()
         Cursos_Formacion.My.MyApplication.Main({})
@@ -38,17 +38,19 @@ Public Class InicioTests
     End Sub
 
     <Fact>
-    Public Sub Directorio_RechazaContrasenaMalaYOtroDominio()
+    Public Sub Directorio_RechazaContrasenaMalaOtroDominioYEmpleadoInactivo()
         Assert.False(New autenticarLDAP().autenticarUsuarioLDAP("LDAP://", "mail.solvirel-e.example", "ana@solvirel-pt.example", "pepe123"))
         Assert.False(New autenticarLDAP().autenticarUsuarioLDAP("LDAP://", "mail.solvirel-e.example", "pepe@otro.example", "pepe123"))
         Assert.Equal({"Error de autenticación, compruebe los datos."}, Entrar("pepe@otro.example", "pepe123"))
+        Sql("UPDATE empleados SET is_activo_doraemon = 0 WHERE cod_empleado = 1001")
+        Assert.Equal({"Error de autenticación, compruebe los datos."}, Entrar("pepe", "pepe123"))
     End Sub
 
     <Fact>
     Public Sub Externo_EntraConSuClaveYNoConOtra()
         Assert.Equal({"Error de autenticación, compruebe los datos."}, Entrar("externo", "mala", True))
         Assert.Empty(Entrar("externo", "externo123", True))
-        Assert.NotNull(VentanaAbierta())
+        Assert.Equal(CStr(Sql("SELECT id_usuario FROM usuarios_sistema WHERE username = 'externo'")), VentanaAbierta()._auth_id)
         VentanaAbierta().Close()
     End Sub
 
