@@ -1,7 +1,7 @@
 Public Class CorreoTests
     <Fact>
     Public Sub EnvioMail_BajaLosAdjuntosYEnviaDesdeElUsuario()
-        Sql("REPLACE INTO empleados (cod_empleado, email, is_activo_doraemon) VALUES (1001, 'pepe@solvirel-e.example', 1)")
+        Sql("REPLACE INTO empleados VALUES (1001, 'pepe@solvirel-e.example', 1, '12345678', '12345678Z', 'Pepe Pérez')")
         Assert.Empty(Entrar("pepe", "pepe123"))
         VentanaAbierta().Close()
         File.WriteAllText(Remota & "801.pdf", "primer adjunto")

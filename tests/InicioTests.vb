@@ -1,7 +1,7 @@
 Public Class InicioTests
     Public Sub New()
         Cursos_Formacion.My.MyProject.Forms.Panelinicio = Nothing ' each test starts from a new login window
-        Sql("REPLACE INTO empleados (cod_empleado, email, is_activo_doraemon) VALUES (1001, 'pepe@solvirel-e.example', 1), (1002, 'ana@solvirel-pt.example', 1);
+        Sql("REPLACE INTO empleados VALUES (1001, 'pepe@solvirel-e.example', 1, '12345678', '12345678Z', 'Pepe Pérez'), (1002, 'ana@solvirel-pt.example', 1, '87654321', '87654321X', 'Ana Sousa');
              DELETE FROM usuarios_sistema WHERE username = 'externo';
              INSERT INTO usuarios_sistema (username, password) VALUES ('externo', AES_ENCRYPT(MD5('externo123'), 'formacion'));
              REPLACE INTO permissions VALUES (1, 'cursos.subir'), (2, 'cursos.ver');
