@@ -9,12 +9,12 @@ Public Class Curso_Formacion
     Dim lect As MySqlDataReader
     Public _auth_id As String
     Public _permisos As ArrayList
-    Dim tabla_01 As New DataTable
+    Dim tabla_cursos As New DataTable
 
     Private Sub SubirArchivos_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'cargar resto de combobox
         RemoveHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
-        cargarcursos(ComboBox1, tabla_01)
+        cargarcursos(ComboBox1, tabla_cursos)
         ComboBox1.ResetText()
         ComboBox1.SelectedIndex = -1
         AddHandler ComboBox1.SelectedIndexChanged, AddressOf ComboBox1_SelectedIndexChanged
@@ -341,8 +341,8 @@ ORDER BY id_tipo_curso DESC"
 
         Dim adaptador = New MySqlDataAdapter(sql, cnx.conexion)
 
-        ' Clearing first keeps a reload from duplicating rows. tabla_01 also stays the full list
-        ' that the Ctrl+B filter searches.
+        ' Clearing first keeps a reload from duplicating rows. tabla_cursos also stays the full
+        ' list that the Ctrl+B filter searches.
         tbl.Clear()
         adaptador.Fill(tbl)
 
@@ -365,19 +365,19 @@ ORDER BY id_tipo_curso DESC"
             'Dim input One at a time
             number = sender.Text.ToString.Split(" ").Count
             For I = 0 To (number - 1)
-                Dim dene As String = sender.Text.ToString.Split(" ")(I).Replace("'", "''")
+                Dim palabra As String = sender.Text.ToString.Split(" ")(I).Replace("'", "''")
 
                 If (I = 0) Then
-                    criteria = "curso like '%" + dene + "%'"
+                    criteria = "curso like '%" + palabra + "%'"
                 Else
 
-                    criteria = criteria + " and curso like '%" + dene + "%'"
+                    criteria = criteria + " and curso like '%" + palabra + "%'"
                 End If
             Next
 
-            ' Binding to a filtered copy leaves tabla_01 whole, so each search starts again from
-            ' the full list.
-            sender.DataSource = seleccionarDentroTabla(criteria, tabla_01)
+            ' Binding to a filtered copy leaves tabla_cursos whole, so each search starts again
+            ' from the full list.
+            sender.DataSource = seleccionarDentroTabla(criteria, tabla_cursos)
             sender.DisplayMember = "curso"
             sender.ValueMember = "id_curso"
 
@@ -408,7 +408,7 @@ ORDER BY id_tipo_curso DESC"
             cnx.abrirConexion()
         End If
 
-        Dim dnis_final As String
+        Dim ubicacion_pdfs As String
         Dim dni_a_sustituir As String
         Dim dni_db As String
         Dim siglas_curso As String
@@ -416,7 +416,7 @@ ORDER BY id_tipo_curso DESC"
         Dim delegacion_curso As String
         Dim siglas_cliente As String
         Dim id_curso As Integer
-        Dim nombre_curso As String
+        Dim fecha_realizacion As String
         Dim caducidad_real As String
 
         Try
@@ -427,20 +427,20 @@ ORDER BY id_tipo_curso DESC"
 
                 If .ShowDialog() = Windows.Forms.DialogResult.OK Then
                     TextBox1.Text = .SelectedPath
-                    dnis_final = TextBox1.Text 'ubicación de los pdf a subir
+                    ubicacion_pdfs = TextBox1.Text 'ubicación de los pdf a subir
 
                     ' The folder name must hold the course id in square brackets and the
                     ' completion date in parentheses. For example, "Course [42] (15/03/2024)"
                     ' gives id 42 and that date. If either pair is missing, the Split index throws
                     ' and the Catch below only shows the message.
                     id_curso = .SelectedPath.Split("[")(1).Split("]")(0)
-                    nombre_curso = .SelectedPath.Split("(")(1).Split(")")(0)
+                    fecha_realizacion = .SelectedPath.Split("(")(1).Split(")")(0)
                     ' Setting SelectedValue raises ComboBox1_SelectedIndexChanged, which clears
                     ' the grid. This line must stay ahead of the loop that adds the rows.
                     ComboBox1.SelectedValue = id_curso
                     ' The date must be set before the query below, because the expiry is worked
                     ' out from DateTimePicker1.Value.
-                    DateTimePicker1.Value = DateValue(nombre_curso)
+                    DateTimePicker1.Value = DateValue(fecha_realizacion)
 
 
                     If Not cnx.isOpen Then
@@ -486,7 +486,7 @@ ORDER BY id_tipo_curso DESC"
 
                     For Each foundFile As String In My.Computer.FileSystem.GetFiles(
                            TextBox1.Text, FileIO.SearchOption.SearchTopLevelOnly, "*.pdf")
-                        dni_a_sustituir = foundFile.Replace(dnis_final + Path.DirectorySeparatorChar, "") 'eliminar la ubicación de los pdf
+                        dni_a_sustituir = foundFile.Replace(ubicacion_pdfs + Path.DirectorySeparatorChar, "") 'eliminar la ubicación de los pdf
                         ' The text before the first dot is the DNI used to match employees, so
                         ' "12345678.pdf" gives "12345678". listado holds each DNI once for the
                         ' query, but every file still gets its own grid row.
@@ -499,7 +499,7 @@ ORDER BY id_tipo_curso DESC"
                         ' Values follow the column order set in the Load handler. Index 12 gets
                         ' the date text taken from the folder name. Indexes 1, 2, 3, 9 and 10 stay
                         ' empty until consulta_datos_subir fills them.
-                        DataGridView1.Rows.Add(dni_db, "", "", "", caducidad_real, siglas_curso, vigencia_curso, delegacion_curso, siglas_cliente, "", "", id_curso, nombre_curso)
+                        DataGridView1.Rows.Add(dni_db, "", "", "", caducidad_real, siglas_curso, vigencia_curso, delegacion_curso, siglas_cliente, "", "", id_curso, fecha_realizacion)
                         ' With the blank new-row turned off, Button1_Click walks only rows that
                         ' came from files.
                         DataGridView1.AllowUserToAddRows = False
@@ -544,11 +544,11 @@ ORDER BY id_tipo_curso DESC"
         'recorrer tabla para ir viendo en el datagrid los que existen en la BBDD y los que no exiten
         ' Iterate through DataTable
         For recorrido = 0 To tbl.Rows.Count - 1
-            Dim numero_empleado As String = tbl.Rows(recorrido).Item(0)
+            Dim dni_num As String = tbl.Rows(recorrido).Item(0)
 
             ' Iterate through Rows in DataGridView
             For Each row As DataGridViewRow In DataGridView1.Rows
-                If (row.Cells(0).Value = numero_empleado) Then
+                If (row.Cells(0).Value = dni_num) Then
                     'Lo actualizamos cuando coincida el DNI_NUM
                     DataGridView1.Item(3, row.Index).Value = tbl.Rows(recorrido).Item(1) 'Actualizamos el dni_sf del empleado encontrado dentro del datagridview
                     DataGridView1.Item(9, row.Index).Value = tbl.Rows(recorrido).Item(2) 'Actualizamos el nombre completo del empleado encontrado dentro del datagridview
