@@ -117,7 +117,6 @@ Public Class Curso_Formacion
         ' current culture's short date pattern uses that order.
         Dim fecha_q = " STR_TO_DATE('" + fecha.ToShortDateString + "', '%d/%m/%Y') "
         Dim estado As String
-        Dim fecha_realiza As String
         Dim nombre_fichero_local As String
         If (ComboBox1.Text = "") Then
             MsgBox("Indica un curso para asignar el pdf")
@@ -138,7 +137,6 @@ Public Class Curso_Formacion
                     nombre_fichero_pdf = DataGridView1.Item(1, row.Index).Value.ToString 'nombre del fichero pdf añadido
                     id_empleado = DataGridView1.Item(10, row.Index).Value 'ID de empleado en la BBDD de la empresa
                     id_curso = DataGridView1.Item(11, row.Index).Value
-                    fecha_realiza = MySqlHelper.EscapeString(DataGridView1.Item(12, row.Index).Value)
                     ' The local file must be exactly the DNI plus ".pdf" in the chosen folder.
                     ' FileMode.Open below throws if it is missing, which rolls back the whole
                     ' batch.
@@ -482,8 +480,6 @@ ORDER BY id_tipo_curso DESC"
                     End While
                     lect.Close()
 
-                    Dim Total_horas As String = 0
-
                     For Each foundFile As String In My.Computer.FileSystem.GetFiles(
                            TextBox1.Text, FileIO.SearchOption.SearchTopLevelOnly, "*.pdf")
                         dni_a_sustituir = foundFile.Replace(ubicacion_pdfs + Path.DirectorySeparatorChar, "") 'eliminar la ubicación de los pdf
@@ -609,16 +605,10 @@ ORDER BY id_tipo_curso DESC"
 
         lect = cnx.consulta(sql)
         While lect.Read
-            Dim vigencia_curso As String = IIf(IsDBNull(lect.Item("Vigencia")), "Sin Caducidad", lect.Item("Vigencia"))
             ' A missing delegation or client is shown here as "Común", whereas Button2_Click uses
             ' an empty string for file naming.
             delegacion = IIf(IsDBNull(lect.Item("Delegacion")), "Común", IIf(lect.Item("Delegacion") = "Comun", "Común", lect.Item("Delegacion")))
             cliente = IIf(IsDBNull(lect.Item("Cliente")), "Común", IIf(lect.Item("Cliente") = "Comun", "Común", lect.Item("Cliente")))
-            Dim caducidad As Boolean = If(vigencia_curso = "Sin Caducidad", True, False)
-            Dim cadu_eterna = "0000-00-00"
-            Dim date_potencial As DateTime = DateTimePicker1.Value
-            date_potencial = date_potencial.AddDays(Val(vigencia_curso))
-            Dim caducidad_real As String = IIf(caducidad = True, cadu_eterna, date_potencial.ToString)
             siglas_curso = IIf(IsDBNull(lect.Item("siglas")), "", lect.Item("siglas"))
         End While
         lect.Close()
